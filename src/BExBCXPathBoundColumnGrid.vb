@@ -61,7 +61,7 @@ Public Class BExBCXPathBoundColumnGrid
   ''' <summary>
   ''' Holds a reference of the XPath in the XML Document which should be linked
   ''' </summary>
-  Property XPath() As String
+  Property XPath() As String Implements IBExBCXPathBoundControl.XPath
     Get
       Return oXPATH
     End Get

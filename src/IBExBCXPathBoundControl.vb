@@ -5,6 +5,7 @@
 Public Interface IBExBCXPathBoundControl
     Sub SetXPathWithFullNode(ByVal lMyNode As System.Xml.XmlNode)
     Property XPathNSMgr() As System.Xml.XmlNamespaceManager
+    Property XPath() As String
     Sub XPathSetXPath(ByVal iXPath As String, ByVal iDataRootNode As System.Xml.XmlElement, ByVal iDataNSMgr As System.Xml.XmlNamespaceManager)
     Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iDataRootNode As System.Xml.XmlElement, ByVal iDataNSMgr As System.Xml.XmlNamespaceManager)
     Sub XPathSetXPathData(ByVal iDataRootNode As System.Xml.XmlElement, ByVal iDataNSMgr As System.Xml.XmlNamespaceManager _

@@ -59,7 +59,7 @@ Namespace BExBCXPath
         ''' </summary>
         ''' <param name="Value">sets the XPath to do so</param>
         ''' <value>The XPath.</value>
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Get
                 Return Me.oXPATH
             End Get

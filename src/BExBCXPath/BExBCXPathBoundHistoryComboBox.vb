@@ -54,7 +54,7 @@ Namespace BExBCXPath
             End Set
         End Property
 
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Get
                 Return oXPATH
             End Get

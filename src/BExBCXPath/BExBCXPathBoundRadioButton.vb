@@ -39,7 +39,7 @@ Public Class BExBCXPathBoundRadioButton
         End Set
     End Property
 
-    Property XPath() As String
+    Property XPath() As String Implements IBExBCXPathBoundControl.XPath
         Get
             Return Me.oXPATH
         End Get
