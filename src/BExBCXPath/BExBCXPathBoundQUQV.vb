@@ -6,7 +6,7 @@ Imports dramevel.bi.et.common.F4Service
 
 Namespace BExBCXPath
 Public Class BExBCXPathBoundQUQV
-	Implements Global.IBExBCXPathBoundControl, IBExBCRegSetGet, IBExBCValidateInput
+	Implements IBExBCXPathBoundControl, IBExBCRegSetGet, IBExBCValidateInput
 
 	Public F4DialogRequestQV As IF_F4StandardInterfaces.F4DialogReturnValueService
 	Public F4DialogRequestQU As IF_F4StandardInterfaces.F4DialogReturnValuesService
@@ -196,7 +196,7 @@ Public Class BExBCXPathBoundQUQV
 
 	Protected oNSMGR As System.Xml.XmlNamespaceManager
 
-	Property XPathNSMgr() As System.Xml.XmlNamespaceManager Implements Global.IBExBCXPathBoundControl.XPathNSMgr
+	Property XPathNSMgr() As System.Xml.XmlNamespaceManager Implements IBExBCXPathBoundControl.XPathNSMgr
 		Get
 			XPathNSMgr = oNSMGR
 		End Get
@@ -211,7 +211,7 @@ Public Class BExBCXPathBoundQUQV
 	Private Const cQUERYVIEWVALUE As String = "/bi:param[@name='QUERY_VIEW']/@value"
 
 
-	Public Property XPath() As String
+	Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
 		Get
 			XPath = oXPATH
 		End Get
@@ -221,22 +221,22 @@ Public Class BExBCXPathBoundQUQV
 	End Property
 
 	Private mMyNode As System.Xml.XmlNode
-	Public Sub SetXPathWithFullNode(ByVal lMyNOde As System.Xml.XmlNode) Implements Global.IBExBCXPathBoundControl.SetXPathWithFullNode
+	Public Sub SetXPathWithFullNode(ByVal lMyNOde As System.Xml.XmlNode) Implements IBExBCXPathBoundControl.SetXPathWithFullNode
 		mMyNode = lMyNOde
 	End Sub
 
-	Sub XPathSetXPath(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements Global.IBExBCXPathBoundControl.XPathSetXPath
+	Sub XPathSetXPath(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPath
 		XPathNSMgr = iNSMGR
 		XPathRootNode = iRootNode
 		XPath = iXPath
 	End Sub
 
-	Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements Global.IBExBCXPathBoundControl.XPathSetXPathRetrieving
+	Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPathRetrieving
 		Me.XPathSetXPath(iXPath, iRootNode, iNSMGR)
 		Me.XPathRetrieveValue()
 	End Sub
 
-	Sub XPathSetXPathData(ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager, Optional ByVal iRetrieving As Boolean = False, Optional ByVal iRegistryGet As Boolean = False) Implements Global.IBExBCXPathBoundControl.XPathSetXPathData
+	Sub XPathSetXPathData(ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager, Optional ByVal iRetrieving As Boolean = False, Optional ByVal iRegistryGet As Boolean = False) Implements IBExBCXPathBoundControl.XPathSetXPathData
 		XPathRootNode = iRootNode
 		XPathNSMgr = iNSMGR
 		If iRetrieving Then
@@ -250,7 +250,7 @@ Public Class BExBCXPathBoundQUQV
 
 	Private mRetrieving As Boolean = False
 
-	Private Sub XPathRetrieveValue(Optional ByVal iRegistryGet As Boolean = False) Implements Global.IBExBCXPathBoundControl.XPathRetrieveValue
+	Private Sub XPathRetrieveValue(Optional ByVal iRegistryGet As Boolean = False) Implements IBExBCXPathBoundControl.XPathRetrieveValue
 		' Set before any text box or radio button changes. The TextChanged and CheckedChanged
 		' handlers check this flag, so loading does not write a half-loaded state back into the
 		' XML or the registry.
@@ -290,7 +290,7 @@ Public Class BExBCXPathBoundQUQV
 		mRetrieving = False
 	End Sub
 
-	Private Sub XPathCommitValue() Implements Global.IBExBCXPathBoundControl.XPathCommitValue
+	Private Sub XPathCommitValue() Implements IBExBCXPathBoundControl.XPathCommitValue
 		If mRetrieving Then Exit Sub
 		' Until XPathSetXPath or XPathSetXPathData supplies a root node and a path, nothing is
 		' written.
