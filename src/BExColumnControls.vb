@@ -608,7 +608,7 @@ Public Class BExDataGridStyleF4Help
 
             score = BExRegistryServices.RegistryGet(mRegKeyAppKey, mRegKeyValueKey, lDefault)
             If score <> lDefault Then
-                DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DefaultValue = BExTypeConversions.ParseType(DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DataType, score)
+                DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DefaultValue = BExDTA2XMLDoc.ParseType(DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DataType, score)
             End If
         Catch ex As Exception
         End Try

@@ -341,12 +341,12 @@ Partial Public Class BExColumnGrid
                 CType(cStyle, IBExBCRegSetGet).RegGetValue(BExTrace.APPPrefix, iEl.GetAttribute("SETGETID"), BExControlsConst.EnumRegMode.GetValuesFromMaster)
                 Dim lValue As String = BExBCRegSetGet.RegGetValue(BExTrace.APPPrefix, iEl.GetAttribute("SETGETID"), BExControlsConst.EnumRegMode.SetValuesAtSlave, "--/\--")
                 If lValue <> "--/\--" Then
-                    cDCO.DefaultValue = BExTypeConversions.ParseType(cDCO.DataType, lValue)
+                    cDCO.DefaultValue = BExDTA2XMLDoc.ParseType(cDCO.DataType, lValue)
                 End If
             Else
                 Dim lValue As String = BExBCRegSetGet.RegGetValue(BExTrace.APPPrefix, iEl.GetAttribute("SETGETID"), BExControlsConst.EnumRegMode.SetValuesAtSlave, "--/\--")
                 If lValue <> "--/\--" Then
-                    cDCO.DefaultValue = BExTypeConversions.ParseType(cDCO.DataType, lValue)
+                    cDCO.DefaultValue = BExDTA2XMLDoc.ParseType(cDCO.DataType, lValue)
                 End If
             End If
         End If
