@@ -385,10 +385,10 @@ Partial Public Class BExColumnGrid
             If e.Action = DataRowAction.Add Then
                 If mNumbercol Then
                     ' Primes the default for the next new row. The current row's number is written
-                    ' explicitly just below.
-                    mdcoNumberCol.DefaultValue = VisibleRowCount() + 2
+                    ' explicitly just below; the count already holds the row just added.
+                    mdcoNumberCol.DefaultValue = VisibleRowCount() + 1
                     BExTrace.WriteLine("Action Add: Set Default to " + CInt(mdcoNumberCol.DefaultValue).ToString)
-                    e.Row(cNumberColName) = VisibleRowCount() + 1
+                    e.Row(cNumberColName) = VisibleRowCount()
                     BExTrace.WriteLine("Action Add: Set Col to " + CInt(e.Row(cNumberColName)).ToString)
                 End If
                 ' Counts the row just added. The row that makes the count reach MAXROW is deleted
