@@ -118,7 +118,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                     ' Element names are compared lower-cased, so "CheckBox" and "checkbox" build
                     ' the same control.
                     Select Case lConfigEL.LocalName.ToLower
-                        Case "checkbox", "radiobutton", "text", "textfield", "textf4", "text", "dropdown", "integer", "historycombobox", "input", "textbox", "queryviewxorquery", "control"
+                        Case "checkbox", "radiobutton", "text", "textfield", "textf4", "text", "dropdown", "integer", "historycombobox", "combobox", "input", "textbox", "queryviewxorquery", "control"
                             lControl = MakeInputControl(lConfigEL, iArgs)
                         Case "grid"
                             lControl = MakeGridControl(lConfigEL, iArgs)
