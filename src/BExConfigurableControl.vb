@@ -57,8 +57,8 @@ Public Class BExConfigurableControl : Inherits UserControl
     Dim lControl As Control
     Dim lConNode As XmlNode
 
-        'Clear control list
-        While Me.PictureBox1.Controls.Count > 0
+        'Clear control list, on the top-level call only: a group's call keeps what stands before it
+        While iParentControl Is Nothing AndAlso Me.PictureBox1.Controls.Count > 0
             Me.PictureBox1.Controls.RemoveAt(0)
         End While
 
