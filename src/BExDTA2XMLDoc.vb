@@ -250,7 +250,7 @@ Public Class BExDTA2XMLDoc
 #If TRACE Then
                                     Trace.Assert(mXP.IndexOf("[" & cROWINDEX & "]") > 0)
 #End If
-                                    Dim mXRowPath2 As String = mXP.Substring(mXP.IndexOf("[" & cROWINDEX & "]") + "[" & cROWINDEX & "]/".Length)
+                                    Dim mXRowPath2 As String = mXP.Substring(mXP.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
 
                                     mXNode = mXRow.SelectSingleNode(mXRowPath2, iNSMgr)
 
@@ -289,7 +289,7 @@ Public Class BExDTA2XMLDoc
                             Trace.Assert(mXRowPath2.IndexOf("[" & cROWINDEX & "]") > 0)
 #End If
 
-                            Dim mXSubPath As String = mXRowPath2.Substring(mXRowPath2.IndexOf("[" & cROWINDEX & "]") + "[" & cROWINDEX & "]/".Length)
+                            Dim mXSubPath As String = mXRowPath2.Substring(mXRowPath2.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
 
 
                             mXNode = mXRow.SelectSingleNode(mXSubPath, iNSMgr)
