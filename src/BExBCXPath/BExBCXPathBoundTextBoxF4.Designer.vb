@@ -34,7 +34,7 @@ Namespace BExBCXPath
             Me.txtValue.Name = "txtValue"
             Me.txtValue.Size = New System.Drawing.Size(203, 20)
             Me.txtValue.TabIndex = 0
-            Me.txtValue.Text = "TextBox1"
+            Me.txtValue.Text = ""
             '
             'btnMore
             '
