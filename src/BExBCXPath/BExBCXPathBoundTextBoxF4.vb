@@ -23,8 +23,8 @@ Namespace BExBCXPath
 #Region "New Thread"
 
         Public Sub New()
-            ' InitializeComponent assigns the designer text, which raises TextChanged. No write
-            ' results, because no root node is set yet.
+            ' InitializeComponent sets up the inner text box. Its TextChanged writes nothing yet,
+            ' because no root node is set.
             oXPATH = ""
             InitializeComponent()
         End Sub
@@ -61,15 +61,15 @@ Namespace BExBCXPath
         ''' </summary>
         ''' <param name="Value">sets the XPath to do so</param>
         ''' <value>The XPath.</value>
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Get
                 Return Me.oXPATH
             End Get
             Set(ByVal Value As String)
                 Me.oXPATH = Value
                 ' Setting XPath immediately commits the current text to the new path.
-                ' XPathSetXPathRetrieving therefore writes the current text into the node before
-                ' reading it back.
+                ' XPathSetXPathRetrieving sets the path without it, so it reads the document's
+                ' value.
                 XPathCommitValue()
             End Set
         End Property
@@ -106,7 +106,9 @@ Namespace BExBCXPath
         ''' <param name="iRootNode">The new root node</param>
         ''' <param name="iNSMGR">The new namespace manager</param>
         Public Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPathRetrieving
-            Me.XPathSetXPath(iXPath, iRootNode, iNSMGR)
+            Me.XPathNSMgr = iNSMGR
+            Me.XPathRootNode = iRootNode
+            Me.oXPATH = iXPath
             Me.XPathRetrieveValue()
         End Sub
 
