@@ -51,6 +51,8 @@ Public Class BExBCDataBoundComboBox
         Set(ByVal Value As Integer)
             If Value < -1 OrElse Value >= Me.Items.Count Then Value = -1
             MyBase.SelectedIndex = Value
+            ' A box bound to data goes back to its current row on the first -1; the second holds.
+            If Value = -1 Then MyBase.SelectedIndex = -1
         End Set
     End Property
 
