@@ -12,7 +12,7 @@ Public Class ColumnGridTests
     End Function
 
     Private Shared Function Styles(ByVal iGrid As Control) As GridColumnStylesCollection
-        Return iGrid.Controls.OfType(Of DataGrid)().Single().TableStyles(0).GridColumnStyles
+        Return DataGridOf(iGrid).TableStyles(0).GridColumnStyles
     End Function
 
     <Fact>
@@ -80,11 +80,9 @@ Public Class ColumnGridTests
 
     <Fact>
     Public Sub CellsAreTypedUnderTheColumnsRule()
-        Dim lGrid = Grid("<grid NAME='G'><column NAME='I' TYPE='INTEGER' XPATH='r[$ROWINDEX]/@i'/><column NAME='O' TYPE='TEXTOLD' XPATH='r[$ROWINDEX]/@o'/></grid>")
         Dim lData = Xml("<d><r i='1' o='x'/></d>")
-        Shown(lGrid)
-        CType(lGrid, IBExBCXPathBoundControl).XPathSetXPathData(lData.DocumentElement, Nothing, True)
-        Dim lDataGrid = lGrid.Controls.OfType(Of DataGrid)().Single()
+        Dim lGrid = ShownGrid("<grid NAME='G'><column NAME='I' TYPE='INTEGER' XPATH='r[$ROWINDEX]/@i'/><column NAME='O' TYPE='TEXTOLD' XPATH='r[$ROWINDEX]/@o'/></grid>", lData)
+        Dim lDataGrid = DataGridOf(lGrid)
         lDataGrid.CurrentCell = New DataGridCell(0, 1)
         TypeInto(CType(Styles(lGrid)("O"), DataGridTextBoxColumn).TextBox, "it's")
         lDataGrid.CurrentCell = New DataGridCell(0, 0)
@@ -96,12 +94,10 @@ Public Class ColumnGridTests
 
     <Fact>
     Public Sub DropDownColumnPicksKeyForRowAndDefault()
-        Dim lGrid = Grid("<grid NAME='G'><column NAME='D' TYPE='DROPDOWN' XPATH='r[$ROWINDEX]/@d'><valuehelpentry VALUEKEY='k1' CAPTION='One'/><valuehelpentry VALUEKEY='k2' CAPTION='Two'/></column>" &
-                         "<column NAME='C' TYPE='COMBOBOX' XPATH='r[$ROWINDEX]/@c'><valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b'/></column></grid>")
         Dim lData = Xml("<d><r d='k1' c='a'/></d>")
-        Shown(lGrid)
-        CType(lGrid, IBExBCXPathBoundControl).XPathSetXPathData(lData.DocumentElement, Nothing, True)
-        Dim lDataGrid = lGrid.Controls.OfType(Of DataGrid)().Single()
+        Dim lGrid = ShownGrid("<grid NAME='G'><column NAME='D' TYPE='DROPDOWN' XPATH='r[$ROWINDEX]/@d'><valuehelpentry VALUEKEY='k1' CAPTION='One'/><valuehelpentry VALUEKEY='k2' CAPTION='Two'/></column>" &
+                              "<column NAME='C' TYPE='COMBOBOX' XPATH='r[$ROWINDEX]/@c'><valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b'/></column></grid>", lData)
+        Dim lDataGrid = DataGridOf(lGrid)
         lDataGrid.CurrentCell = New DataGridCell(0, 0)
         Dim lDropDown = CType(Styles(lGrid)("D"), BExDataGridStyleDropDown).ComboBox
         Assert.True(lDropDown.Visible)

@@ -53,14 +53,10 @@ Public Class F4Tests
     <Fact>
     Public Sub GridColumnValueHelpReachesRowAndDefault()
         Dim lKey = NewKey()
-        Dim lGrid As New BExBCXPathBoundColumnGrid
-        lGrid.ConfigNode = Xml("<grid NAME='G'><column NAME='K' XPATH='r[$ROWINDEX]/@k'/>" &
-                               "<column NAME='V' TYPE='F4TEXT' XPATHSEPARATOR=':' XPATH1='@client' XPATH1TYPE='READONLY' XPATH2='r[$ROWINDEX]/@v' SETGETID='" & lKey & "'/></grid>").DocumentElement
-        lGrid.ExecLoad()
         Dim lData = Xml("<d client='C1'><r k='1' v='a'/><r k='2' v='b'/></d>")
-        Shown(lGrid)
-        CType(lGrid, IBExBCXPathBoundControl).XPathSetXPathData(lData.DocumentElement, Nothing, True)
-        Dim lDataGrid = lGrid.Controls.OfType(Of DataGrid)().Single()
+        Dim lGrid = ShownGrid("<grid NAME='G'><column NAME='K' XPATH='r[$ROWINDEX]/@k'/>" &
+                              "<column NAME='V' TYPE='F4TEXT' XPATHSEPARATOR=':' XPATH1='@client' XPATH1TYPE='READONLY' XPATH2='r[$ROWINDEX]/@v' SETGETID='" & lKey & "'/></grid>", lData)
+        Dim lDataGrid = DataGridOf(lGrid)
         Dim lStyle = CType(lDataGrid.TableStyles(0).GridColumnStyles("V"), BExDataGridStyleF4Help)
         Dim lAsked As String = Nothing
         lStyle.F4DialogRequest = Function(iValue, iParent)

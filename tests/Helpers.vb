@@ -49,6 +49,22 @@ Public Module Helpers
         Return lControl
     End Function
 
+    ''' <summary>
+    ''' A column grid from its config, shown and bound to the data's rows.
+    ''' </summary>
+    Public Function ShownGrid(ByVal iConfig As String, ByVal iData As XmlDocument) As BExBCXPathBoundColumnGrid
+        Dim lGrid As New BExBCXPathBoundColumnGrid
+        lGrid.ConfigNode = Xml(iConfig).DocumentElement
+        lGrid.ExecLoad()
+        Shown(lGrid)
+        CType(lGrid, IBExBCXPathBoundControl).XPathSetXPathData(iData.DocumentElement, Nothing, True)
+        Return lGrid
+    End Function
+
+    Public Function DataGridOf(ByVal iGrid As Control) As DataGrid
+        Return iGrid.Controls.OfType(Of DataGrid)().Single()
+    End Function
+
     Public Function Find(Of T As Control)(ByVal iParent As Control, ByVal iName As String) As T
         Return CType(iParent.Controls.Find(iName, True)(0), T)
     End Function
