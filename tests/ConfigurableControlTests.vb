@@ -10,7 +10,7 @@ Public Class ConfigurableControlTests
             "<l WIDTH='500' HEIGHT='400' BACKGROUNDCOLOR='#102030'>" &
             "<label NAME='L' CAPTION='Hello' LEFT='5' TOP='6' WIDTH='70' HEIGHT='18' COLOR='Red' BACKGROUNDCOLOR='transparent'/>" &
             "<text NAME='T' XPATH='@t' LEFT='80' TOP='6' WIDTH='100' HEIGHT='20' ANCHOR='TLR'/>" &
-            "<unknown NAME='U'/>" &
+            "<unknown NAME='U'/><label NAME='BadColor' COLOR='no colour' BACKGROUNDCOLOR='#12'/>" &
             "<group NAME='G' GROUP='Box' LEFT='5' TOP='40' WIDTH='300' HEIGHT='100'><checkbox NAME='C' CAPTION='Check' XPATH='@c'/></group>" &
             "<textfield NAME='TF' XPATH='@tf'/><integer NAME='I' XPATH='@i'/><textf4 NAME='F' XPATH='@f'/>" &
             "<dropdown NAME='D' XPATH='@d'/><historycombobox NAME='H' XPATH='@h'/><combobox NAME='CB' XPATH='@cb'/>" &
@@ -41,8 +41,9 @@ Public Class ConfigurableControlTests
         Assert.IsType(Of PictureBox)(Find(Of Control)(lControl, "P"))
         Assert.IsType(Of BExBCXPathBoundColumnGrid)(Find(Of Control)(lControl, "GR"))
         Assert.Empty(lControl.Controls.Find("U", True))
+        Assert.Equal(New Label().ForeColor, Find(Of Label)(lControl, "BadColor").ForeColor)
         ' The controls before the group stay: the group's own call must not clear them.
-        Assert.Equal(13, lControl.Controls(0).Controls.Count)
+        Assert.Equal(14, lControl.Controls(0).Controls.Count)
     End Sub
 
     <Fact>
