@@ -23,6 +23,9 @@ Public Class BExBCHistTextBox
     ''' </summary>
     Private Const cHistorySuffix As String = "_HISTORY"
 
+    ''' <summary>
+    ''' Kept as the layouts set it; the combo box draws its own border.
+    ''' </summary>
     Public Property BorderStyle As BorderStyle
     Public Property Charlist As String = ""
     ''' <summary>
@@ -33,6 +36,9 @@ Public Class BExBCHistTextBox
     ''' Entries are kept without aging; the layouts set zero.
     ''' </summary>
     Public Property HistoryAging As TimeSpan
+    ''' <summary>
+    ''' None: the list is not filtered while the user types.
+    ''' </summary>
     Public Property HistoryAutoFilter As EnumHistoryAutoFilter
     Public Property HistoryLength As Integer = 15
     ''' <summary>
