@@ -391,9 +391,9 @@ Partial Public Class BExColumnGrid
                     e.Row(cNumberColName) = VisibleRowCount()
                     BExTrace.WriteLine("Action Add: Set Col to " + CInt(e.Row(cNumberColName)).ToString)
                 End If
-                ' Counts the row just added. The row that makes the count reach MAXROW is deleted
-                ' again at once, so MAXROW 0 or absent means no cap.
-                If mMaxRows > 0 AndAlso VisibleRowCount() >= mMaxRows Then
+                ' Counts the row just added. A row that makes the count pass MAXROW is deleted
+                ' again at once, so at most MAXROW rows stay; MAXROW 0 or absent means no cap.
+                If mMaxRows > 0 AndAlso VisibleRowCount() > mMaxRows Then
                     Try
                         BExTrace.WriteLine("RowChanged:Add: Pre Deleteline")
                         e.Row.Delete()

@@ -69,13 +69,15 @@ Public Class ColumnGridTests
     End Sub
 
     <Fact>
-    Public Sub RowThatReachesMaxRowIsTakenBack()
+    Public Sub RowPastMaxRowIsTakenBack()
         Dim lGrid = Grid("<grid NAME='G' MAXROW='3' NRCOL='X'><column NAME='A' XPATH='r[$ROWINDEX]/@a'/></grid>")
         Dim lData = Xml("<d><r a='1'/><r a='2'/><r a='3'/><r a='4'/></d>")
         CType(lGrid, IBExBCXPathBoundControl).XPathSetXPathRetrieving("", lData.DocumentElement, Nothing)
+        Assert.Equal(3, lGrid.DataTable.Rows.Count)
         lGrid.DataTable.Rows.Add(Nothing, "5")
+        Assert.Equal(New Object() {1, 2, 3}, lGrid.DataTable.Rows.Cast(Of DataRow).Select(Function(r) r("__NR__")).ToArray())
         CType(lGrid, IBExBCXPathBoundControl).XPathCommitValue()
-        Assert.Equal("<d><r a=""1"" /><r a=""2"" /></d>", lData.OuterXml)
+        Assert.Equal("<d><r a=""1"" /><r a=""2"" /><r a=""3"" /></d>", lData.OuterXml)
     End Sub
 
     <Fact>
