@@ -58,7 +58,8 @@ Public Class BExDTA2XMLDoc
         Dim mXRowPath As String
 
         ' Row template: a column with a plain XPATH ends the scan. Otherwise the first
-        ' non-READONLY entry among XPATH1 to XPATH100 is taken, stopping at the first empty one.
+        ' non-READONLY entry among XPATH1 to XPATH100 is taken and ends it too; a column's entries
+        ' stop at the first empty one.
         ' The template must contain [$ROWINDEX], since the surplus-row removal below cuts the path
         ' there and Substring throws when it is absent.
         For Each mColumn In iDTA.Columns
@@ -75,6 +76,7 @@ Public Class BExDTA2XMLDoc
                 End If
 
             Next
+            If mRowTemplate <> String.Empty Then Exit For
         Next
         ' mIDX is the 1-based position of the row, so the nth table row is written to the nth XML
         ' row instance.
@@ -94,9 +96,9 @@ Public Class BExDTA2XMLDoc
                     End If
 
                     If CStr(mColumn.ExtendedProperties("XPATHSEPARATOR")) <> String.Empty Then
-                        ' Only the first character of XPATHSEPARATOR is used for splitting.
-                        Dim mSeparator = CChar(mColumn.ExtendedProperties("XPATHSEPARATOR"))
-                        Dim maVal() As String = mVal.Split(mSeparator)
+                        ' The whole XPATHSEPARATOR splits, as XMLDoc2DataTable joins with it.
+                        Dim mSeparator = CStr(mColumn.ExtendedProperties("XPATHSEPARATOR"))
+                        Dim maVal() As String = mVal.Split(New String() {mSeparator}, StringSplitOptions.None)
                         Dim maXPath As New ArrayList
                         Dim mCnt2 As Integer = 0
                         For mItem As Integer = 1 To 100
@@ -200,6 +202,7 @@ Public Class BExDTA2XMLDoc
                     Exit For
                 End If
             Next
+            If mXPath <> String.Empty Then Exit For
         Next
 #If TRACE Then
         System.Diagnostics.Trace.Assert(mXPath <> String.Empty, "$ no xpath column in grid")

@@ -49,6 +49,20 @@ Public Class DataTableXmlTests
         Assert.Equal("<bi:r b=""X"" f=""f2"" x=""z"" xmlns:bi=""" & BiNamespace & """ />", lRows(1).OuterXml)
     End Sub
 
+    <Fact>
+    Public Sub SeparatedColumnBeforeAPathlessOneGivesTheRowPath()
+        Dim lGrid As New BExColumnGrid
+        lGrid.ConfigNode = Xml("<grid NAME='G'><column NAME='S' XPATHSEPARATOR='; ' XPATH1='r[$ROWINDEX]/@x' XPATH2='r[$ROWINDEX]/@y'/><column NAME='N'/></grid>").DocumentElement
+        lGrid.ExecLoad()
+        Dim lData = Xml("<d><r x='1' y='2'/><r x='3' y='4'/></d>")
+        BExDTA2XMLDoc.XMLDoc2DataTable(lData.DocumentElement, lGrid.DataTable, Nothing)
+        Assert.Equal("1; 2|null", Values(lGrid.DataTable.Rows(0)))
+        lGrid.DataTable.Rows(0)("S") = "5; 6"
+        lGrid.DataTable.Rows(1).Delete()
+        BExDTA2XMLDoc.DataTable2XMLDoc(lGrid.DataTable, lData.DocumentElement, Nothing)
+        Assert.Equal("<d><r x=""5"" y=""6"" /></d>", lData.OuterXml)
+    End Sub
+
     <Theory>
     <InlineData(GetType(Integer), "12", 12)>
     <InlineData(GetType(Integer), "NULL", Nothing)>
