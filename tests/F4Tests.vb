@@ -28,6 +28,11 @@ Public Class F4Tests
         lBox.Controls.OfType(Of Button)().Single().PerformClick()
         Assert.Equal("from event", lData.DocumentElement.GetAttribute("f"))
         Assert.Equal("from event", Stored(lKey))
+
+        Dim lStale As New BExBCXPathBoundTextBoxF4 With {.Text = "stale"}
+        lStale.XPathSetXPathRetrieving("@f", lData.DocumentElement, Nothing)
+        Assert.Equal("from event", lStale.Text)
+        Assert.Equal("from event", lData.DocumentElement.GetAttribute("f"))
     End Sub
 
     <Fact>
@@ -48,6 +53,7 @@ Public Class F4Tests
         Dim lData = Xml("<d c='3'/>")
         Dim lBox = F4Box("<textf4 NAME='F' XPATHSEPARATOR='--' XPATH1='@a' XPATH2='@c'/>", lData)
         Assert.Equal("--3", lBox.Text)
+        Assert.Equal("<d c=""3"" a="""" />", lData.OuterXml)
     End Sub
 
     <Fact>

@@ -289,19 +289,16 @@ Namespace BExBCXPath
                 Else
                     If Me.oRootNode IsNot Nothing Then
                         Dim lValue As String
-                        Dim lXPathSeparator As Char
+                        Dim lXPathSeparator As String
                         lValue = Me.Text
                         lXPathSeparator = ChrW(0)
                         If Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") IsNot Nothing Then
-                            ' CChar keeps only the first character of XPATHSEPARATOR, while
-                            ' retrieval joins with the whole attribute value.
-                            lXPathSeparator = CChar(Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR").Value)
+                            ' The whole XPATHSEPARATOR splits, as retrieval joins with it.
+                            lXPathSeparator = Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR").Value
                         End If
-                        ' CStr of a Char always has length one, even for ChrW(0), so this branch
-                        ' depends only on the attribute being present.
                         If Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") IsNot Nothing AndAlso CStr(lXPathSeparator) <> String.Empty Then
                             Dim lValueAr As String()
-                            lValueAr = lValue.Split(New Char() {lXPathSeparator})
+                            lValueAr = lValue.Split(New String() {lXPathSeparator}, StringSplitOptions.None)
 
                             ' falls mehrere Bestätigungen
 
