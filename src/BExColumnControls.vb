@@ -45,7 +45,7 @@ Public Class BExDataGridStyleDropDown
     Protected Overrides Function Commit(ByVal dataSource As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer) As Boolean
         Me.mComboBox.Bounds = Rectangle.Empty
         Me.mComboBox.Visible = False
-        AddHandler Me.mComboBox.SelectedIndexChanged, AddressOf Me.mComboBoxValueChanged
+        RemoveHandler Me.mComboBox.SelectedIndexChanged, AddressOf Me.mComboBoxValueChanged
         ' Nothing is written when no change was made since Edit.
         If Not Me.isEditing Then
             Return True
@@ -64,6 +64,8 @@ Public Class BExDataGridStyleDropDown
     End Function
 
     Protected Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As System.Drawing.Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
+        ' The grid may call Edit again without a Commit between; the handler is attached once.
+        RemoveHandler Me.mComboBox.SelectedIndexChanged, AddressOf Me.mComboBoxValueChanged
         Dim lValue As Object = Me.GetColumnValueAtRow(source, rowNum)
         Dim lStringValue As String
         ' A DBNull cell opens with NullText as its value.
@@ -209,6 +211,7 @@ Public Class BExDataGridStyleDropDown
             If 0 < Me.mComboBox.SelectedIndex Then
                 Me.mComboBox.SelectedIndex -= 1
                 Me.mComboBox.Focus()
+                e.Handled = True
                 Exit Sub
             Else
                 BExAccessibility.PlaySound(BExAccessibility.EnumBCSounds.Error_Sound)
@@ -289,7 +292,7 @@ Public Class BExDataGridStyleDropDown
 
     Private Sub mComboBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles mComboBox.KeyPress
         If e.KeyChar = "A" Then
-            MsgBox("A")
+            BExTrace.WriteLine("A")
         End If
     End Sub
 
@@ -363,8 +366,8 @@ Public Class BExDataGridStyleF4Help
     Protected Overrides Function Commit(ByVal dataSource As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer) As Boolean
         Me.mF4Text.Visible = False
         Me.mF4Button.Visible = False
-        AddHandler Me.mF4Button.Click, AddressOf Me.mF4ButtonClick
-        AddHandler Me.mF4Text.TextChanged, AddressOf Me.mF4TextValueChanged
+        RemoveHandler Me.mF4Button.Click, AddressOf Me.mF4ButtonClick
+        RemoveHandler Me.mF4Text.TextChanged, AddressOf Me.mF4TextValueChanged
 
         If Not Me.isEditing Then
 
@@ -384,6 +387,9 @@ Public Class BExDataGridStyleF4Help
     End Function
 
     Protected Overrides Sub Edit(ByVal source As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer, ByVal bounds As System.Drawing.Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
+        ' As in the drop-down column: the handlers are attached once, after the text is loaded.
+        RemoveHandler Me.mF4Text.TextChanged, AddressOf Me.mF4TextValueChanged
+        RemoveHandler Me.mF4Button.Click, AddressOf Me.mF4ButtonClick
         Dim lValue As Object = Me.GetColumnValueAtRow(source, rowNum)
         Dim lStringValue As String
         If lValue Is System.DBNull.Value Then

@@ -96,7 +96,7 @@ Public Class ColumnGridTests
 
     <Fact>
     Public Sub DropDownColumnPicksKeyForRowAndDefault()
-        Dim lData = Xml("<d><r d='k1' c='a'/></d>")
+        Dim lData = Xml("<d><r d='k1' c='a'/><r c='a'/></d>")
         Dim lGrid = ShownGrid("<grid NAME='G'><column NAME='D' TYPE='DROPDOWN' XPATH='r[$ROWINDEX]/@d'><valuehelpentry VALUEKEY='k1' CAPTION='One'/><valuehelpentry VALUEKEY='k2' CAPTION='Two'/></column>" &
                               "<column NAME='C' TYPE='COMBOBOX' XPATH='r[$ROWINDEX]/@c'><valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b'/></column></grid>", lData)
         Dim lDataGrid = DataGridOf(lGrid)
@@ -109,8 +109,11 @@ Public Class ColumnGridTests
         Assert.Equal("k2", lGrid.DataTable.Columns("D").DefaultValue)
         CType(Styles(lGrid)("C"), BExDataGridStyleComboBox).ComboBox.SelectedIndex = 1
         lDataGrid.CurrentCell = New DataGridCell(0, 0)
+        ' Opening an empty cell after a commit leaves it empty.
+        lDataGrid.CurrentCell = New DataGridCell(1, 0)
+        lDataGrid.CurrentCell = New DataGridCell(1, 1)
         CType(lGrid, IBExBCXPathBoundControl).XPathCommitValue()
-        Assert.Equal("<d><r d=""k2"" c=""b"" /></d>", lData.OuterXml)
+        Assert.Equal("<d><r d=""k2"" c=""b"" /><r c=""a"" /></d>", lData.OuterXml)
     End Sub
 
     <Fact>

@@ -84,6 +84,10 @@ Public Class F4Tests
         Threading.Thread.Sleep(1)
         lDataGrid.Controls.OfType(Of Button)().Single(Function(b) b.Visible).PerformClick()
         Assert.Equal("from event", lGrid.DataTable.Rows(0)("V"))
+        ' Only opening another cell after a commit stores nothing.
+        lDataGrid.CurrentCell = New DataGridCell(1, 1)
+        lDataGrid.CurrentCell = New DataGridCell(1, 0)
+        Assert.Equal("from event", Stored(lKey))
         CType(lGrid, IBExBCXPathBoundControl).XPathCommitValue()
         Assert.Equal("<d client=""C1""><r k=""1"" v=""from event"" /><r k=""2"" v=""chosen"" /></d>", lData.OuterXml)
     End Sub
