@@ -148,6 +148,7 @@ Public Class ColumnGridTests
         lTable.Rows.Add(1)
         lTable.Rows.Add(0)
         lTable.Rows.Add(7)
+        lTable.Rows.Add(DBNull.Value)
         Dim lStyle As New BExDataGridStyleImage With {.MappingName = "I", .ImageList = lImages}
         Dim lTableStyle As New DataGridTableStyle With {.MappingName = "T"}
         lTableStyle.GridColumnStyles.Add(lStyle)
@@ -163,5 +164,7 @@ Public Class ColumnGridTests
             lPaint.Invoke(lStyle, New Object() {Graphics.FromImage(lCell), New Rectangle(0, 0, 20, 20), lSource, lDrawn.Row})
             Assert.Equal(lDrawn.Expected.ToArgb(), lCell.GetPixel(8, 8).ToArgb())
         Next
+        ' An empty cell can be entered.
+        lDataGrid.CurrentCell = New DataGridCell(3, 0)
     End Sub
 End Class
