@@ -79,12 +79,16 @@ Public Class BExConfigurableControl : Inherits UserControl
         End If
 
         ' If the picture fails to load, the error is traced and the background is left empty. The
-        ' rest of the layout is still built.
+        ' rest of the layout is still built. A group's picture goes behind the group.
         If iConfigXMLNode.HasAttribute("PICTURE") Then
             Try
-                Me.PictureBox1.Image = New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                If iParentControl Is Me Then
+                    Me.PictureBox1.Image = New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                Else
+                    iParentControl.BackgroundImage = New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                End If
             Catch e As Exception
-                Me.PictureBox1.Image = Nothing
+                If iParentControl Is Me Then Me.PictureBox1.Image = Nothing
                 BExTrace.WriteException("$ Attempt to load : " & _
                                         iConfigXMLNode.GetAttribute("PICTURE") & _
                                         " failed!", _
@@ -98,9 +102,9 @@ Public Class BExConfigurableControl : Inherits UserControl
                 ' Any value containing "transparent", in any case, counts as transparent. Other
                 ' values go to ParseColor. A parse failure is traced and the old colour is kept.
                 If iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR").ToLower.IndexOf("transparent") <> -1 Then 'indexof result
-                    Me.BackColor = Color.Transparent
+                    iParentControl.BackColor = Color.Transparent
                 Else
-                    Me.BackColor = BExTypeConversions.ColorConversion.ParseColor(iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR"))
+                    iParentControl.BackColor = BExTypeConversions.ColorConversion.ParseColor(iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR"))
                 End If
             End If
         Catch ex As Exception
@@ -629,7 +633,7 @@ Public Class BExConfigurableControl : Inherits UserControl
         If Not iNode Is Nothing Then
 
             icmb.Items.Clear()
-            Select Case BExXMLShared.ParseAttrStringVal(lDefNode, "@type", "DropDown").ToLower
+            Select Case BExXMLShared.ParseAttrStringVal(iNode, "@type", "DropDown").ToLower
                 Case "dropdown", "combo"
                     icmb.DropDownStyle = ComboBoxStyle.DropDown
                 Case "dropdownlist", "listbox"
@@ -654,7 +658,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                             lIndex = icmb.Items.IndexOf(lkey)
                         End If
 
-                        If BExXMLShared.ParseAttrBoolVal(lDefNode, cATTR_DEFAULT, False) Then
+                        If BExXMLShared.ParseAttrBoolVal(lEl, "@" & cATTR_DEFAULT, False) Then
                             lIndexDefault = icmb.Items.IndexOf(lkey)
                         End If
                     End If
@@ -663,9 +667,9 @@ Public Class BExConfigurableControl : Inherits UserControl
             Next
             Dim blnresetatstart As Boolean = BExXMLShared.ParseAttrBoolVal(iNode, "@reset", False)
             Try
-                ' The default entry wins when reset is requested or the text is still "%INIT", but
-                ' only if a default was found.
-                If (blnresetatstart Or icmb.Text = "%INIT") And Not (lIndexDefault = -1) Then
+                ' The default entry wins when reset is requested or the captured text is "%INIT",
+                ' but only if a default was found.
+                If (blnresetatstart Or lReg = "%INIT") And Not (lIndexDefault = -1) Then
                     icmb.Text = CStr(icmb.Items(lIndexDefault))
                     icmb.SelectedIndex = lIndexDefault
                 End If

@@ -6,12 +6,14 @@ Public Class ConfigurableControlTests
     <Fact>
     Public Sub LayoutBecomesForm()
         Dim lData = Xml("<d/>")
+        Dim lPicture = IO.Path.GetTempFileName()
+        Call New Bitmap(4, 4).Save(lPicture)
         Dim lControl = Configured(
             "<l WIDTH='500' HEIGHT='400' BACKGROUNDCOLOR='#102030'>" &
             "<label NAME='L' CAPTION='Hello' LEFT='5' TOP='6' WIDTH='70' HEIGHT='18' COLOR='Red' BACKGROUNDCOLOR='transparent'/>" &
             "<text NAME='T' XPATH='@t' LEFT='80' TOP='6' WIDTH='100' HEIGHT='20' ANCHOR='TLR'/>" &
             "<unknown NAME='U'/><label NAME='BadColor' COLOR='no colour' BACKGROUNDCOLOR='#12'/>" &
-            "<group NAME='G' GROUP='Box' LEFT='5' TOP='40' WIDTH='300' HEIGHT='100'><checkbox NAME='C' CAPTION='Check' XPATH='@c'/></group>" &
+            "<group NAME='G' GROUP='Box' LEFT='5' TOP='40' WIDTH='300' HEIGHT='100' BACKGROUNDCOLOR='#405060' PICTURE='" & lPicture & "'><checkbox NAME='C' CAPTION='Check' XPATH='@c'/></group>" &
             "<textfield NAME='TF' XPATH='@tf'/><integer NAME='I' XPATH='@i'/><textf4 NAME='F' XPATH='@f'/>" &
             "<dropdown NAME='D' XPATH='@d'/><historycombobox NAME='H' XPATH='@h'/><combobox NAME='CB' XPATH='@cb'/>" &
             "<radiobutton NAME='R' CAPTION='Radio' XPATH='@r'/><queryviewxorquery NAME='Q' XPATH='bi:q'/><picture NAME='P' SRC='none.png'/>" &
@@ -29,6 +31,10 @@ Public Class ConfigurableControlTests
         Dim lGroup = Find(Of GroupBox)(lControl, "G")
         Assert.Equal("Box", lGroup.Text)
         Assert.Same(lGroup, Find(Of BExBCXPathBoundCheckBox)(lControl, "C").Parent)
+        ' A group's colour and picture are the group's own.
+        Assert.Equal(Color.FromArgb(&H40, &H50, &H60), lGroup.BackColor)
+        Assert.NotNull(lGroup.BackgroundImage)
+        Assert.Null(CType(lControl.Controls(0), PictureBox).Image)
         Assert.IsType(Of BExBCXPathBoundTextBox)(Find(Of Control)(lControl, "T"))
         Assert.True(Find(Of BExBCXPathBoundTextBox)(lControl, "TF").Multiline)
         Assert.Equal(IBExBCRestriction.BExBCRestrictionMode.Integer, Find(Of BExBCXPathBoundTextBox)(lControl, "I").RestrictionMode)
@@ -125,6 +131,17 @@ Public Class ConfigurableControlTests
         lCaptioned.SelectedKey = ""
         Assert.Equal(-1, lCaptioned.SelectedIndex)
         Assert.Equal("", lCaptioned.SelectedKey)
+    End Sub
+
+    <Fact>
+    Public Sub ComboBoxTakesItsTypeAndDefaultEntry()
+        Dim lData = Xml("<d/>")
+        Dim lControl = Configured("<l><combobox NAME='CB' XPATH='@cb' SETGETID='" & NewKey() & "' type='dropdownlist'>" &
+                                  "<valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b' DEFAULT='X'/></combobox></l>", lData)
+        Dim lBox = Find(Of ComboBox)(lControl, "CB")
+        Assert.Equal(ComboBoxStyle.DropDownList, lBox.DropDownStyle)
+        Assert.Equal("b", lBox.Text)
+        Assert.Equal("<d cb=""b"" />", lData.OuterXml)
     End Sub
 
     <Fact>
