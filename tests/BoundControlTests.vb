@@ -90,7 +90,7 @@ Public Class BoundControlTests
     Public Sub HistoryComboBoxCommitsValueAndHistory()
         Dim lKey = NewKey()
         Dim lData = Xml("<d h='first'/>")
-        Dim lBox As New BExBCXPathBoundHistoryComboBox With {.DropDownStyle = ComboBoxStyle.DropDown, .RegKeyAppKey = "BExControls", .RegKeyValueKey = lKey}
+        Dim lBox As New BExBCXPathBoundHistoryComboBox With {.RegKeyAppKey = "BExControls", .RegKeyValueKey = lKey}
         CType(lBox, IBExBCXPathBoundControl).XPathSetXPathRetrieving("@h", lData.DocumentElement, Nothing)
         Assert.Equal("first", lBox.Text)
         lBox.Text = "second"

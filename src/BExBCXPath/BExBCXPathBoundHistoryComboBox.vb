@@ -29,8 +29,9 @@ Namespace BExBCXPath
 #Region " Constructor "
         Public Sub New()
             MyBase.New()
-            ' The user can only pick listed items and cannot type free text.
-            DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+            ' The user can type free text as well as pick listed items, and a stored value
+            ' that is not listed is shown.
+            DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown
         End Sub
 #End Region
 
