@@ -46,6 +46,8 @@ Public Class QueryViewTests
         lPanel.txtCubeName.Text = "C1"
         Assert.Equal("QUERY", lData.DocumentElement.FirstChild.Attributes("value").Value)
         Assert.Equal("QUERY=Q1,INFOCUBE=C1", Params(lData))
+        lPanel.txtQueryName.Text = "Q2"
+        Assert.Equal("QUERY=Q2,INFOCUBE=C1", Params(lData))
 
         lPanel.rbtView.PerformClick()
         Assert.Equal("QUERY_VIEW", lData.DocumentElement.FirstChild.Attributes("value").Value)

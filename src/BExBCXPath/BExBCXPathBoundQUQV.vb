@@ -88,14 +88,17 @@ Public Class BExBCXPathBoundQUQV
 	End Sub
 
 	''' <summary>
-	''' This only recolours the box. A new query name reaches the XML when the cube name or the mode
-	''' changes next.
+	''' Recolours the box. With a cube name present, a valid new query name is committed at once;
+	''' without one it waits for the cube name, so that validation does not move the focus away.
 	''' </summary>
 	Private Sub txtQueryName_TextChanged(sender As Object, e As EventArgs) Handles txtQueryName.TextChanged
 		If (txtQueryName.Text = Nothing) OrElse txtQueryName.Text = "" Then
 			txtQueryName.BackColor = System.Drawing.SystemColors.Info
 		Else
 			txtQueryName.BackColor = System.Drawing.Color.White
+		End If
+		If Not mRetrieving AndAlso txtCubeName.Text <> "" Then
+			If ValidateInput() Then XPathCommitValue()
 		End If
 	End Sub
 
