@@ -1,14 +1,14 @@
 Public Class BExControlsConst
     ''' <summary>
     ''' How a control uses the registry. Names with the same value are one mode: NORegistry,
-    ''' NO_STORE_NO_READ and no_reg neither read nor store; STOREONLY and no_regset don't store.
+    ''' NO_STORE_NO_READ and no_reg neither read nor store; STOREONLY stores; no_regset doesn't store.
     ''' </summary>
     Public Enum EnumRegMode
         NORegistry = 0
         NO_STORE_NO_READ = 0
         no_reg = 0
         STOREONLY = 1
-        no_regset = 1
+        no_regset = 2
         BOTH = 3
         APPDEFAULT = 3
         Normal = 3

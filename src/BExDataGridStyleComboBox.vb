@@ -73,7 +73,7 @@ Public Class BExDataGridStyleComboBox
   Public Sub RegSetValue() Implements IBExBCRegSetGet.RegSetValue
     If mRegInit Then
       If Not mRegKeyAppKey Is Nothing AndAlso mRegKeyAppKey.Length > 0 Then
-        If RegMode <> BExControlsConst.EnumRegMode.NO_STORE_NO_READ AndAlso RegMode <> BExControlsConst.EnumRegMode.STOREONLY Then
+        If RegMode <> BExControlsConst.EnumRegMode.NO_STORE_NO_READ AndAlso RegMode <> BExControlsConst.EnumRegMode.no_regset Then
           BExRegistryServices.RegistrySet(RegKeyAppKey, mRegKeyValueKey, mComboBox.SelectedKey)
         End If
       End If

@@ -69,10 +69,10 @@ Public Class BExDataGridStyleComboBoxActivateable
 
   Public Sub RegSetValue() Implements IBExBCRegSetGet.RegSetValue
     ' The registry write needs recorded keys, a non-empty app key, and a mode other than
-    ' NO_STORE_NO_READ or STOREONLY.
+    ' NO_STORE_NO_READ or no_regset.
     If mRegInit Then
       If Not mRegKeyAppKey Is Nothing AndAlso mRegKeyAppKey.Length > 0 Then
-        If RegMode <> BExControlsConst.EnumRegMode.NO_STORE_NO_READ AndAlso RegMode <> BExControlsConst.EnumRegMode.STOREONLY Then
+        If RegMode <> BExControlsConst.EnumRegMode.NO_STORE_NO_READ AndAlso RegMode <> BExControlsConst.EnumRegMode.no_regset Then
           BExRegistryServices.RegistrySet(RegKeyAppKey, mRegKeyValueKey, mComboBox.SelectedKey)
         End If
       End If

@@ -52,7 +52,8 @@ Public Class RegistryTests
 
     <Theory>
     <InlineData(BExControlsConst.EnumRegMode.NO_STORE_NO_READ, False)>
-    <InlineData(BExControlsConst.EnumRegMode.STOREONLY, False)>
+    <InlineData(BExControlsConst.EnumRegMode.STOREONLY, True)>
+    <InlineData(BExControlsConst.EnumRegMode.no_regset, False)>
     <InlineData(BExControlsConst.EnumRegMode.ForceRest, True)>
     Public Sub ModesThatKeepAValueFromBeingStored(ByVal iMode As BExControlsConst.EnumRegMode, ByVal iStores As Boolean)
         Dim lKey = NewKey()
