@@ -302,7 +302,7 @@ Partial Public Class BExColumnGrid
             End If
         Next lic
         Try
-            lDTSCOLSTYLE.HeaderText = el.GetAttribute("CAPTION")
+            lDTSCOLSTYLE.HeaderText = If(el.HasAttribute("CAPTION"), el.GetAttribute("CAPTION"), lColumnName)
         Catch ex As Exception
             lDTSCOLSTYLE.HeaderText = lColumnName
         End Try

@@ -59,7 +59,7 @@ Public Class BExConfigurableControl : Inherits UserControl
 
         'Clear control list, on the top-level call only: a group's call keeps what stands before it
         While iParentControl Is Nothing AndAlso Me.PictureBox1.Controls.Count > 0
-            Me.PictureBox1.Controls.RemoveAt(0)
+            Me.PictureBox1.Controls(0).Dispose()
         End While
 
         ' Without a parent, WIDTH and HEIGHT size this control itself, and the new controls go
@@ -156,7 +156,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                     If Not lControl Is Nothing Then
                         SetControlPositionAndColor(lControl, lConfigEL)
                         SetTextFromBackend(lControl, lConfigEL)
-                        If lControl.Name Is Nothing Then
+                        If lControl.Name = String.Empty Then
                             lControl.Name = "ABC" & BExGUID.GetGuid25
                         End If
                         ' Top-level controls go into PictureBox1, not Me. SetData and

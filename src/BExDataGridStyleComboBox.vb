@@ -167,9 +167,10 @@ Public Class BExDataGridStyleComboBox
       mEnableEvents = True
 
     Else
-      ' Without mSetByMe raised, any change event this assignment raises reaches the handlers,
-      ' which write to the row when mEnableEvents is already True.
+      ' mSetByMe is raised, so the change events this assignment raises write nothing to the row.
+      mSetByMe = True
       mComboBox.SelectedKey = column_value
+      mSetByMe = False
       mComboBox.Visible = False
     End If
 
@@ -287,7 +288,7 @@ Public Class BExDataGridStyleComboBox
     ' No Return here, so the checks below still run on the same key. Those subtract 131072 from
     ' KeyData and compare the remainder, so only one exact combination matches, and e.Control
     ' must also be set.
-    If e.Control AndAlso (e.KeyData = Keys.PageDown) Then
+    If e.Control AndAlso (e.KeyCode = Keys.PageDown) Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
     End If

@@ -189,9 +189,10 @@ Public Class BExDataGridStyleComboBoxActivateable
       mEnableEvents = True
 
     Else
-      ' mSetByMe is not raised here, so any change event this assignment raises reaches the
-      ' handlers, which write to the row when mEnableEvents is True.
+      ' mSetByMe is raised, so the change events this assignment raises write nothing to the row.
+      mSetByMe = True
       mComboBox.SelectedKey = column_value
+      mSetByMe = False
       mComboBox.Visible = False
       mF4Text.Visible = True
     End If
@@ -312,7 +313,7 @@ Public Class BExDataGridStyleComboBoxActivateable
     ' This first branch does not return, so the checks below still run. They subtract 131072
     ' from KeyData and compare the rest, each matching one exact key combination while e.Control
     ' is set.
-    If e.Control AndAlso (e.KeyData = Keys.PageDown) Then
+    If e.Control AndAlso (e.KeyCode = Keys.PageDown) Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
     End If
