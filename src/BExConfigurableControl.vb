@@ -82,10 +82,11 @@ Public Class BExConfigurableControl : Inherits UserControl
         ' rest of the layout is still built. A group's picture goes behind the group.
         If iConfigXMLNode.HasAttribute("PICTURE") Then
             Try
+                Dim lPicture As New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
                 If iParentControl Is Me Then
-                    Me.PictureBox1.Image = New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                    Me.PictureBox1.Image = lPicture
                 Else
-                    iParentControl.BackgroundImage = New Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                    iParentControl.BackgroundImage = lPicture
                 End If
             Catch e As Exception
                 If iParentControl Is Me Then Me.PictureBox1.Image = Nothing
@@ -621,7 +622,6 @@ Public Class BExConfigurableControl : Inherits UserControl
 
     Dim lEl As XmlElement
     Dim lConNode As XmlNode
-    Dim lDefNode As XmlNode = Nothing
 
     Dim lkey As String
     ' The current text, which may have been restored from the registry, is captured before the
