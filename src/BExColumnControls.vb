@@ -78,7 +78,7 @@ Public Class BExDataGridStyleDropDown
         oCurrMang = source
 
         If cellIsVisible Then
-            Me.mComboBox.Bounds = New Rectangle(bounds.X + 0, bounds.Y + 0, bounds.Width, bounds.Height)
+            Me.mComboBox.Bounds = New Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height)
             ' While mComboBoxValueChanged runs, this flag keeps Edit from writing the stored
             ' value back into the combo box, so the user's new selection is not replaced and
             ' SelectedIndexChanged is not raised again.
@@ -498,7 +498,7 @@ Public Class BExDataGridStyleF4Help
         ' Date ticks are 100 ns, so the click is handled only when more than 1000 ticks (0.1
         ' ms) have passed since mBlockTime. mBlockTime starts at Date.MinValue, so the first
         ' click always passes.
-        If lt <= -1000 * 1 Then
+        If lt <= -1000 Then
             Me.ColumnStartedEditing(mF4Button)
 
             ' Without a dialog delegate, StartF4 handlers receive the text box and are

@@ -357,7 +357,7 @@ Partial Public Class BExColumnGrid
     ''' 0 is the only table style this control adds.
     ''' </summary>
     Private Sub DataGrid1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DataGrid1.KeyDown
-        If e.KeyData = Keys.Space Or e.KeyCode = Keys.Space Or e.KeyValue = 32 Then
+        If e.KeyData = Keys.Space Or e.KeyCode = Keys.Space Or e.KeyValue = Keys.Space Then
             If DataGrid1.CurrentCell.ColumnNumber >= 0 Then
                 If TypeOf DataGrid1.TableStyles.Item(0).GridColumnStyles.Item(DataGrid1.CurrentCell.ColumnNumber) Is IFocusCell Then
                     BExTrace.WriteLine(" DGRID SETFOCUS!")

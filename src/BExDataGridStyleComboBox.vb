@@ -152,7 +152,7 @@ Public Class BExDataGridStyleComboBox
     oRowNum = rowNum
 
     If cellIsVisible Then
-      mComboBox.Bounds = New System.Drawing.Rectangle(bounds.X + 0, bounds.Y + 0, bounds.Width, bounds.Height)
+      mComboBox.Bounds = New System.Drawing.Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height)
       mComboBox.ResumeLayout()
       mComboBox.Visible = True
 
@@ -285,7 +285,7 @@ Public Class BExDataGridStyleComboBox
   End Sub
 
   Private Sub mComboBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles mComboBox.KeyDown
-    ' No Return here, so the checks below still run on the same key. Those subtract 131072 from
+    ' No Return here, so the checks below still run on the same key. Those subtract Keys.Control from
     ' KeyData and compare the remainder, so only one exact combination matches, and e.Control
     ' must also be set.
     If e.Control AndAlso (e.KeyCode = Keys.PageDown) Then
@@ -293,11 +293,11 @@ Public Class BExDataGridStyleComboBox
       e.Handled = True
     End If
     'drop down by keyboard
-    If (CInt(e.KeyData) - 131072) = 32 AndAlso e.Control Then
+    If (CInt(e.KeyData) - Keys.Control) = Keys.Space AndAlso e.Control Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
       Return
-    ElseIf (CInt(e.KeyData) - 131072) = 40 AndAlso e.Control Then
+    ElseIf (CInt(e.KeyData) - Keys.Control) = Keys.Down AndAlso e.Control Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
       Return

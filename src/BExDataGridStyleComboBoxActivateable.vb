@@ -172,7 +172,7 @@ Public Class BExDataGridStyleComboBoxActivateable
       'In the following the mComboBox is left in the top-left
       'corner of the grid 
       mComboBox.SuspendLayout()
-      mComboBox.Bounds = New System.Drawing.Rectangle(bounds.X + 0, bounds.Y + 0, bounds.Width, bounds.Height)
+      mComboBox.Bounds = New System.Drawing.Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height)
       mComboBox.ResumeLayout()
 
       mComboBox.Visible = True
@@ -310,7 +310,7 @@ Public Class BExDataGridStyleComboBoxActivateable
   End Sub
 
   Private Sub mComboBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles mComboBox.KeyDown
-    ' This first branch does not return, so the checks below still run. They subtract 131072
+    ' This first branch does not return, so the checks below still run. They subtract Keys.Control
     ' from KeyData and compare the rest, each matching one exact key combination while e.Control
     ' is set.
     If e.Control AndAlso (e.KeyCode = Keys.PageDown) Then
@@ -318,11 +318,11 @@ Public Class BExDataGridStyleComboBoxActivateable
       e.Handled = True
     End If
     'drop down by keyboard
-    If (CInt(e.KeyData) - 131072) = 32 AndAlso e.Control Then
+    If (CInt(e.KeyData) - Keys.Control) = Keys.Space AndAlso e.Control Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
       Return
-    ElseIf (CInt(e.KeyData) - 131072) = 40 AndAlso e.Control Then
+    ElseIf (CInt(e.KeyData) - Keys.Control) = Keys.Down AndAlso e.Control Then
       Me.mComboBox.DroppedDown = True
       e.Handled = True
       Return

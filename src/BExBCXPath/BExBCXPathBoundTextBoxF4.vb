@@ -459,7 +459,7 @@ Namespace BExBCXPath
         ''' <summary>
         ''' populate the txtValue control with the value from the registry
         ''' </summary>
-        Public Sub RegGetValue(ByVal iRegKeyAppKey As String, ByVal iRegKeyValueKey As String, Optional ByVal iRegMode As BExControlsConst.EnumRegMode = 3) Implements IBExBCRegSetGet.RegGetValue
+        Public Sub RegGetValue(ByVal iRegKeyAppKey As String, ByVal iRegKeyValueKey As String, Optional ByVal iRegMode As BExControlsConst.EnumRegMode = BExControlsConst.EnumRegMode.Normal) Implements IBExBCRegSetGet.RegGetValue
             txtValue.RegGetValue(iRegKeyAppKey, iRegKeyValueKey, iRegMode)
         End Sub
 
