@@ -447,7 +447,6 @@ Partial Public Class BExColumnGrid
             Try
                 mdcoNumberCol.DefaultValue = VisibleRowCount() + 1
                 BExTrace.WriteLine("Renumber: Set Default to " + CInt(mdcoNumberCol.DefaultValue).ToString)
-                Dim lic2 As Integer = 0
                 For Each lRow In mDta.Rows
                     If iAction = DataRowAction.Delete AndAlso lRow Is iRow Then
                     Else
@@ -458,7 +457,6 @@ Partial Public Class BExColumnGrid
                     If Not lRow.RowState = DataRowState.Deleted AndAlso Not lRow.RowState = DataRowState.Detached Then
                         lRow(cNumberColName) = lic
                     End If
-                    lic2 = lic2 + 1
                 Next lRow
             Catch ex As Exception
             End Try
@@ -475,13 +473,11 @@ Partial Public Class BExColumnGrid
         Dim lRow As DataRow
         VisibleRowCount = 0
         Dim lic As Integer = 0
-        Dim lic2 As Integer = 0
         Try
             For Each lRow In mDta.Rows
                 If Not lRow.RowState = DataRowState.Deleted And Not lRow.RowState = DataRowState.Detached Then
                     lic = lic + 1
                 End If
-                lic2 = lic2 + 1
             Next lRow
             VisibleRowCount = lic
         Catch ex As Exception

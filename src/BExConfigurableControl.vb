@@ -33,8 +33,6 @@ Public Class BExConfigurableControl : Inherits UserControl
                       Optional ByVal iParentControl As Control = Nothing, _
                       Optional ByVal iArgs As Hashtable = Nothing)
 
-    Dim lMaxSize As Size = New Size(0, 0)
-
         CreateControls(iConfigXMLNode, iArgs, iParentControl)
         InitData(iDataParentNode, iDataNSMgr)
     End Sub
@@ -52,7 +50,6 @@ Public Class BExConfigurableControl : Inherits UserControl
 
     Public Sub CreateControls(ByVal iConfigXMLNode As XmlElement, ByVal iArgs As Hashtable, Optional ByVal iParentControl As Control = Nothing)
 
-    Dim lMaxSize As Size = New Size(0, 0)
     Dim lConfigEL As XmlElement  'real object type would be same as parent node => remove specific node vars
     Dim lControl As Control
     Dim lConNode As XmlNode

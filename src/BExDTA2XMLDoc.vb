@@ -100,25 +100,23 @@ Public Class BExDTA2XMLDoc
                         Dim mSeparator = CStr(mColumn.ExtendedProperties("XPATHSEPARATOR"))
                         Dim maVal() As String = mVal.Split(New String() {mSeparator}, StringSplitOptions.None)
                         Dim maXPath As New ArrayList
-                        Dim mCnt2 As Integer = 0
                         For mItem As Integer = 1 To 100
                             Dim mXP As String = CStr(mColumn.ExtendedProperties("XPATH" & mItem.ToString))
                             If mXP = String.Empty Then
                                 Exit For
                             ElseIf CStr(mColumn.ExtendedProperties("XPATH" & mItem.ToString & "TYPE")) <> "READONLY" Then
-                                mCnt2 += 1
                                 maXPath.Add(mXP)
                             End If
                         Next
                         ' Values pair with writable paths by position, and surplus on either side
                         ' is dropped. Example: "a;b;c" with two writable paths writes a and b
                         ' only.
-                        Dim mCount As Integer = Math.Min(mCnt2, maVal.Length)
+                        Dim mCount As Integer = Math.Min(maXPath.Count, maVal.Length)
                         For mItem As Integer = 0 To mCount - 1
                             Dim mXP As String
                             Dim mV As String
                             mXP = CStr(maXPath(mItem))
-                            mV = CStr(maVal.GetValue(mItem))
+                            mV = maVal(mItem)
 
                             ' Example: "rows/row[$ROWINDEX]/@v" for the third row becomes
                             ' "rows/row[3]/@v".
@@ -275,8 +273,7 @@ Public Class BExDTA2XMLDoc
                         Dim mV As String = ""
                         Dim mX As Integer
                         For mX = 0 To maXPath.Count - 1
-                            Dim mV1 As String = CStr(maXVal(mX))
-                            mV &= mV1 & mXSep
+                            mV &= CStr(maXVal(mX)) & mXSep
                         Next
                         ' Drops the trailing separator. Example: two paths give "a;b;", which
                         ' becomes "a;b".

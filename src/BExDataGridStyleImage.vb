@@ -40,7 +40,6 @@ Public Class BExDataGridStyleImage
 
   'Edit Method - Initiates Cell Editing and places host control in grid
   Protected Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
-    Dim strVal As String = Convert.ToString(GetColumnValueAtRow(source, rowNum))
     ''SAP: Do nothing at present
   End Sub
 

@@ -137,8 +137,7 @@ Public Class BExBCXPathBoundQUQV
 		rbtView.Checked = True
 		' Replacing the text with a non-empty value raises TextChanged. In view mode the space
 		' passes ValidateInput and is committed unless the lookup result replaces it.
-		Dim s As String = " "
-		txtViewName.Text = s
+		txtViewName.Text = " "
 		If F4DialogRequestQV Is Nothing Then
 			RaiseEvent StartF4QV(Me, txtViewName)
 		Else

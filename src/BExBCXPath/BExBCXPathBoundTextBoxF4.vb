@@ -226,8 +226,7 @@ Namespace BExBCXPath
                         ' ";" gives "A;;C". With no writable path, the result is an empty string.
                         lMerkmaleFuerWerte = ""
                         For lLoop = 0 To lArrayListSourceNODEValue.Count - 1
-                            Dim lval As String = CStr(lArrayListSourceNODEValue.Item(lLoop))
-                            lMerkmaleFuerWerte = lMerkmaleFuerWerte & lval & lXPathSeparator
+                            lMerkmaleFuerWerte = lMerkmaleFuerWerte & CStr(lArrayListSourceNODEValue.Item(lLoop)) & lXPathSeparator
                         Next
                         ' Only the one trailing separator added by the loop is removed. A trailing
                         ' empty value therefore still leaves a separator, for example "A", ""
@@ -296,7 +295,7 @@ Namespace BExBCXPath
                             ' The whole XPATHSEPARATOR splits, as retrieval joins with it.
                             lXPathSeparator = Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR").Value
                         End If
-                        If Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") IsNot Nothing AndAlso CStr(lXPathSeparator) <> String.Empty Then
+                        If Me.mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") IsNot Nothing AndAlso lXPathSeparator <> String.Empty Then
                             Dim lValueAr As String()
                             lValueAr = lValue.Split(New String() {lXPathSeparator}, StringSplitOptions.None)
 
@@ -340,7 +339,7 @@ Namespace BExBCXPath
                                 Dim lMerkmal As String
                                 Dim lInputValue As String
                                 lMerkmal = CStr(lArrayListXPATH.Item(lLoop))
-                                lInputValue = CStr(lValueAr.GetValue(lLoop))
+                                lInputValue = lValueAr(lLoop)
 
                                 BExXMLServices.BExXMLShared.SetXPATHCreating(Me.oRootNode, Me.oNSMGR, lMerkmal, lInputValue)
                             Next
