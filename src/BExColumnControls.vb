@@ -493,12 +493,12 @@ Public Class BExDataGridStyleF4Help
     End Property
 
     Private Sub mF4ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim lt As Long
-        lt = mBlockTime.Subtract(Date.Now).Ticks
+        Dim lTicks As Long
+        lTicks = mBlockTime.Subtract(Date.Now).Ticks
         ' Date ticks are 100 ns, so the click is handled only when more than 1000 ticks (0.1
         ' ms) have passed since mBlockTime. mBlockTime starts at Date.MinValue, so the first
         ' click always passes.
-        If lt <= -1000 Then
+        If lTicks <= -1000 Then
             Me.ColumnStartedEditing(mF4Button)
 
             ' Without a dialog delegate, StartF4 handlers receive the text box and are
@@ -507,17 +507,17 @@ Public Class BExDataGridStyleF4Help
             If F4DialogRequest Is Nothing Then
                 RaiseEvent StartF4(Me, Me.mF4Text)
             Else
-                Dim lXMPL As System.Xml.XmlNode
+                Dim lXmlNode As System.Xml.XmlNode
                 Dim lNSMGR As System.Xml.XmlNamespaceManager
                 Dim lInputParameter As String = ""
                 If TypeOf Me.Column Is BExDataColumn Then
                     Dim lBExDataColumn As BExDataColumn = CType(Me.Column, BExDataColumn)
-                    lXMPL = lBExDataColumn.XmlNode
+                    lXmlNode = lBExDataColumn.XmlNode
                     lNSMGR = lBExDataColumn.NSMgr
 
                     Dim lSeparator As String
 
-                    Trace.Assert(lXMPL IsNot Nothing)
+                    Trace.Assert(lXmlNode IsNot Nothing)
                     Trace.Assert(lNSMGR IsNot Nothing)
 
                     ' A missing XPATHSEPARATOR property converts to Nothing and falls back to
@@ -540,7 +540,7 @@ Public Class BExDataGridStyleF4Help
                         lType = CStr(Me.Column.ExtendedProperties("XPATH" & i.ToString & "TYPE"))
                         If lXPath = String.Empty Then Exit For
                         If lType = "READONLY" Then
-                            lInputParameter &= SelectXPathValue(lXPath, lXMPL, lNSMGR) & lSeparator
+                            lInputParameter &= SelectXPathValue(lXPath, lXmlNode, lNSMGR) & lSeparator
                         End If
                     Next
 
@@ -610,11 +610,11 @@ Public Class BExDataGridStyleF4Help
         ' unchanged.
         Dim lDefault As String = "--/--"
         Try
-            Dim score As String
+            Dim lStored As String
 
-            score = BExRegistryServices.RegistryGet(mRegKeyAppKey, mRegKeyValueKey, lDefault)
-            If score <> lDefault Then
-                DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DefaultValue = BExDTA2XMLDoc.ParseType(DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DataType, score)
+            lStored = BExRegistryServices.RegistryGet(mRegKeyAppKey, mRegKeyValueKey, lDefault)
+            If lStored <> lDefault Then
+                DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DefaultValue = BExDTA2XMLDoc.ParseType(DirectCast(DataGridTableStyle.DataGrid.DataSource, DataTable).Columns(MappingName).DataType, lStored)
             End If
         Catch ex As Exception
         End Try

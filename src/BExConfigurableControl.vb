@@ -278,7 +278,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                             ByVal iArgs As Hashtable _
                             ) As Control
 
-    Dim Control As IBExBCXPathBoundControl
+    Dim lIBExBCBound As IBExBCXPathBoundControl
     Dim lResCon As Control
         Select Case iNode.LocalName.ToLower
             Case "checkbox"
@@ -287,7 +287,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                 If iNode.HasAttribute(cATTR_DEFAULT) Then
                     lCheckBox.Checked = BExTypeConversions.StringToBool(iNode.GetAttribute(cATTR_DEFAULT))
                 End If
-                Control = lCheckBox
+                lIBExBCBound = lCheckBox
             Case "radiobutton"
                 Dim lRadioButton As New BExControls.BExBCXPath.BExBCXPathBoundRadioButton
                 lRadioButton.Text = iNode.GetAttribute(cATTR_caption)
@@ -298,7 +298,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                 If iNode.HasAttribute("GROUP") Then
                     lRadioButton.Group = iNode.GetAttribute("GROUP")
                 End If
-                Control = lRadioButton
+                lIBExBCBound = lRadioButton
             Case "text", "textfield"
                 Dim lTextBox As New BExControls.BExBCXPath.BExBCXPathBoundTextBox
                 ' A non-numeric MAXLENGTH throws to the caller. An empty one keeps the default
@@ -324,7 +324,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                 If iNode.HasAttribute(cATTR_DEFAULT) Then
                     lTextBox.Text = iNode.GetAttribute(cATTR_DEFAULT)
                 End If
-                Control = lTextBox
+                lIBExBCBound = lTextBox
             Case "textf4"
                 Dim lTextBoxF4 As New BExControls.BExBCXPath.BExBCXPathBoundTextBoxF4
                 'no transparency from designer 
@@ -352,7 +352,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                     End Try
                 End If
 
-                Control = lTextBoxF4
+                lIBExBCBound = lTextBoxF4
                 ' The F4 service is looked up from this element. The query/view control below uses
                 ' fixed keys instead: a multi-value service for queries and a single-value service
                 ' for views.
@@ -360,7 +360,7 @@ Public Class BExConfigurableControl : Inherits UserControl
 
             Case "queryviewxorquery"
                 Dim lQueryViewXorQuery As New BExControls.BExBCXPath.BExBCXPathBoundQUQV
-                Control = lQueryViewXorQuery
+                lIBExBCBound = lQueryViewXorQuery
                 lQueryViewXorQuery.F4DialogRequestQU = CType(F4DefaultServiceProvider.DefInstance.ObtainF4Service("F4:OD:QUCU", GetType(IF_F4StandardInterfaces.F4DialogReturnValuesService)), IF_F4StandardInterfaces.F4DialogReturnValuesService)
                 lQueryViewXorQuery.F4DialogRequestQV = CType(F4DefaultServiceProvider.DefInstance.ObtainF4Service("F4:OD:QV", GetType(IF_F4StandardInterfaces.F4DialogReturnValueService)), IF_F4StandardInterfaces.F4DialogReturnValueService)
 
@@ -372,7 +372,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                 If iNode.HasAttribute(cATTR_DEFAULT) Then
                     lTextBox.Text = iNode.GetAttribute(cATTR_DEFAULT)
                 End If
-                Control = lTextBox
+                lIBExBCBound = lTextBox
             Case "dropdown"
                 Dim lDropDownBox As New BExControls.BExBCXPath.BExBCXPathBoundDropDownBox2
                 BExConfigurableControl.FillDropDownValues(lDropDownBox, iNode)
@@ -381,7 +381,7 @@ Public Class BExConfigurableControl : Inherits UserControl
                     ' that the key exists.
                     lDropDownBox.SelectedKey = iNode.GetAttribute(cATTR_DEFAULT)
                 End If
-                Control = lDropDownBox
+                lIBExBCBound = lDropDownBox
             Case "historycombobox", "combobox"
                 Dim lHistComboBox As New BExControls.BExBCXPath.BExBCXPathBoundHistoryComboBox
                 'Defaults from VB6 Designer
@@ -407,28 +407,28 @@ Public Class BExConfigurableControl : Inherits UserControl
                                           BExControlsConst.EnumRegMode.ForceRest)
                 End If
                 BExConfigurableControl.FillComboBoxValues(lHistComboBox, iNode)
-                Control = lHistComboBox
+                lIBExBCBound = lHistComboBox
             Case Else
                 BExTrace.WriteExceptionADMIN("$ Unknown Type: " & iNode.OuterXml, New Exception("Unknown type"))
         End Select
 
-        If Not Control Is Nothing Then
-            Control.XPath = BExXMLShared.EvalXPATH(iNode.GetAttribute("XPATH"), iArgs)
+        If Not lIBExBCBound Is Nothing Then
+            lIBExBCBound.XPath = BExXMLShared.EvalXPATH(iNode.GetAttribute("XPATH"), iArgs)
             If iNode.GetAttribute("XPATHSEPARATOR") <> String.Empty Then
                 ' When XPATHSEPARATOR is present, the whole element is passed on in addition to
                 ' the XPath set above.
-                Control.SetXPathWithFullNode(iNode)
+                lIBExBCBound.SetXPathWithFullNode(iNode)
             End If
 
-            If TypeOf Control Is IBExBCRegSetGet AndAlso _
+            If TypeOf lIBExBCBound Is IBExBCRegSetGet AndAlso _
                iNode.GetAttribute("SETGETID") <> String.Empty Then
-                CType(Control, IBExBCRegSetGet).RegGetValue(BExTrace.APPPrefix, _
+                CType(lIBExBCBound, IBExBCRegSetGet).RegGetValue(BExTrace.APPPrefix, _
                                       iNode.GetAttribute("SETGETID"), _
                                       BExControlsConst.EnumRegMode.ForceRest)
 
             End If
 
-            lResCon = CType(Control, Control)
+            lResCon = CType(lIBExBCBound, Control)
         Else
             lResCon = Nothing
         End If

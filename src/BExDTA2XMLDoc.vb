@@ -251,9 +251,9 @@ Public Class BExDTA2XMLDoc
 #If TRACE Then
                                     Trace.Assert(mXP.IndexOf("[" & cROWINDEX & "]") > 0)
 #End If
-                                    Dim mXRowPath2 As String = mXP.Substring(mXP.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
+                                    Dim mXSubPath As String = mXP.Substring(mXP.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
 
-                                    mXNode = mXRow.SelectSingleNode(mXRowPath2, iNSMgr)
+                                    mXNode = mXRow.SelectSingleNode(mXSubPath, iNSMgr)
 
                                     If Not mXNode Is Nothing Then
                                         ' An attribute yields its value. Any other node must be an
@@ -265,7 +265,7 @@ Public Class BExDTA2XMLDoc
                                             mXV = CType(mXNode, XmlElement).GetAttribute("value")
                                         End If
                                     End If
-                                    maXPath.Add(mXRowPath2)
+                                    maXPath.Add(mXSubPath)
                                     maXVal.Add(mXV)
                                 End If
                             End If
@@ -280,16 +280,16 @@ Public Class BExDTA2XMLDoc
                         If mV.EndsWith(mXSep) Then mV = mV.Substring(0, mV.Length - mXSep.Length)
                         mNewRow(mColumn.Ordinal) = ParseType(mColumn.DataType, mV)
                     Else ' default
-                        Dim mXRowPath2 As String = CStr(mColumn.ExtendedProperties("XPATH"))
-                        If mXRowPath2 = String.Empty Then
+                        Dim mXP As String = CStr(mColumn.ExtendedProperties("XPATH"))
+                        If mXP = String.Empty Then
                             mNewRow(mColumn.Ordinal) = DBNull.Value
                         Else
 
 #If TRACE Then
-                            Trace.Assert(mXRowPath2.IndexOf("[" & cROWINDEX & "]") > 0)
+                            Trace.Assert(mXP.IndexOf("[" & cROWINDEX & "]") > 0)
 #End If
 
-                            Dim mXSubPath As String = mXRowPath2.Substring(mXRowPath2.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
+                            Dim mXSubPath As String = mXP.Substring(mXP.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]/").Length)
 
 
                             mXNode = mXRow.SelectSingleNode(mXSubPath, iNSMgr)

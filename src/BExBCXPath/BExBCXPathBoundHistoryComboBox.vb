@@ -35,7 +35,7 @@ Namespace BExBCXPath
         End Sub
 #End Region
 
-#Region " IBExBCXPA/thBoundControl Interface Implementation Properties "
+#Region " IBExBCXPathBoundControl Interface Implementation Properties "
 
         Public Property XPathRootNode() As System.Xml.XmlElement
             Get

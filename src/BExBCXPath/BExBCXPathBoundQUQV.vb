@@ -320,7 +320,7 @@ Public Class BExBCXPathBoundQUQV
 	End Sub
 #End Region
 
-#Region "Implementing IABEXBCRegSetget"
+#Region "Implementing IBExBCRegSetGet"
 	Sub RegGetValue() Implements IBExBCRegSetGet.RegGetValue
 		txtViewName.RegGetValue()
 		txtCubeName.RegGetValue()
