@@ -123,12 +123,7 @@ Public Class ColumnGridTests
         lTable.Rows.Add("x")
         Dim lStyle As New BExDataGridStyleComboBoxActivateable With {.MappingName = "A"}
         lStyle.ComboBox.Items.AddRange(New Object() {"x", "y"})
-        Dim lTableStyle As New DataGridTableStyle With {.MappingName = "T"}
-        lTableStyle.GridColumnStyles.Add(lStyle)
-        Dim lDataGrid As New DataGrid
-        lDataGrid.TableStyles.Add(lTableStyle)
-        lDataGrid.DataSource = lTable
-        Shown(lDataGrid)
+        Dim lDataGrid = ShownDataGrid(lTable, lStyle)
         lDataGrid.CurrentCell = New DataGridCell(0, 0)
         Assert.Equal("x", lStyle.ComboBox.Text)
         lStyle.ComboBox.SelectedIndex = 1
@@ -150,12 +145,7 @@ Public Class ColumnGridTests
         lTable.Rows.Add(7)
         lTable.Rows.Add(DBNull.Value)
         Dim lStyle As New BExDataGridStyleImage With {.MappingName = "I", .ImageList = lImages}
-        Dim lTableStyle As New DataGridTableStyle With {.MappingName = "T"}
-        lTableStyle.GridColumnStyles.Add(lStyle)
-        Dim lDataGrid As New DataGrid
-        lDataGrid.TableStyles.Add(lTableStyle)
-        lDataGrid.DataSource = lTable
-        Shown(lDataGrid)
+        Dim lDataGrid = ShownDataGrid(lTable, lStyle)
         Dim lSource = CType(lDataGrid.BindingContext(lTable), CurrencyManager)
         Dim lPaint = GetType(BExDataGridStyleImage).GetMethod("Paint", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing,
                                                                 New Type() {GetType(Graphics), GetType(Rectangle), GetType(CurrencyManager), GetType(Integer)}, Nothing)

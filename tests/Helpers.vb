@@ -61,6 +61,19 @@ Public Module Helpers
         Return lGrid
     End Function
 
+    ''' <summary>
+    ''' A plain DataGrid over iTable, its one column shown through iStyle.
+    ''' </summary>
+    Public Function ShownDataGrid(ByVal iTable As DataTable, ByVal iStyle As DataGridColumnStyle) As DataGrid
+        Dim lTableStyle As New DataGridTableStyle With {.MappingName = iTable.TableName}
+        lTableStyle.GridColumnStyles.Add(iStyle)
+        Dim lDataGrid As New DataGrid
+        lDataGrid.TableStyles.Add(lTableStyle)
+        lDataGrid.DataSource = iTable
+        Shown(lDataGrid)
+        Return lDataGrid
+    End Function
+
     Public Function DataGridOf(ByVal iGrid As Control) As DataGrid
         Return iGrid.Controls.OfType(Of DataGrid)().Single()
     End Function
